@@ -179,6 +179,14 @@ namespace AddinCommonLibrary
                     fTargetLanguages = (Array)fXlateHelper.GetAllTargetLanguages(LVXHELPERLib.ALLOWCROSSENGINE.ALLOW_CROSS_TRUE);
                 }
 
+                // The pair name loaded from the registry sets the index when the list holds it,
+                // so the saved pair is kept rather than replaced by the first one.
+                int savedPair = Array.IndexOf(fEnginePairs, fEnginePair);
+                if (savedPair != -1)
+                {
+                    fCurrentEnginePair = savedPair;
+                }
+
                 // A saved or previous pair index beyond the new list keeps whatever fEnginePair
                 // already holds, such as the registry value or the default, instead of indexing
                 // out of range.
@@ -245,8 +253,9 @@ namespace AddinCommonLibrary
 
                     // When the saved pair has no installed engine, every source and target
                     // combination is tried in order, and the first one with an engine becomes
-                    // current and ends initialization early. SourceTargetToEnginePair also reloads
-                    // the styles and selects style 0 for each combination tried.
+                    // current, with its source and target selected, and ends initialization early.
+                    // SourceTargetToEnginePair also reloads the styles and selects style 0 for each
+                    // combination tried.
                     if (fXlateHelper.IsEngineAvailable(fEnginePair) == 0)
                     {
                         foreach (string src in fSourceLanguages)
@@ -258,6 +267,8 @@ namespace AddinCommonLibrary
                                 this.SourceTargetToEnginePair();
                                 if (fXlateHelper.IsEngineAvailable(fEnginePair) != 0)
                                 {
+                                    fCurrentEngineSource = Array.IndexOf(fSourceLanguages, src);
+                                    fCurrentEngineTarget = Array.IndexOf(fTargetLanguages, trg);
                                     return true;
                                 }
                             }
@@ -305,6 +316,7 @@ namespace AddinCommonLibrary
                             if (fXlateHelper.IsEngineAvailable(lang) != 0)
                             {
                                 fEnginePair = lang;
+                                fCurrentEnginePair = Array.IndexOf(fEnginePairs, lang);
                                 this.EnginePairToSourceTarget();
                                 break;
                             }
@@ -376,9 +388,13 @@ namespace AddinCommonLibrary
                         fEngineStylesKey.SetValue(fLookupDictionaryKeyBase + j.ToString("d2"), j);
                     }
 
-                    // fCurrentEngineStyle is reset to 0 on pair changes but not on load. After
-                    // load, the stored style name can therefore be replaced by the style at index
-                    // 0.
+                    // fCurrentEngineStyle is reset to 0 on pair changes but not on load, so the
+                    // stored style name sets the index when the pair has it; a style loaded from
+                    // the registry is then kept rather than replaced by the style at index 0.
+                    if (Array.IndexOf(fEngineStyles, fEngineStyle) != -1)
+                    {
+                        fCurrentEngineStyle = Array.IndexOf(fEngineStyles, fEngineStyle);
+                    }
                     if (fCurrentEngineStyle < fEngineStyles.Length)
                     {
                         fEngineStyle = (string)fEngineStyles.GetValue(fCurrentEngineStyle);
@@ -1034,9 +1050,9 @@ namespace AddinCommonLibrary
 
             try
             {
-                // IsCancel returns true while the helper's bCancel is 0, meaning no cancel was
-                // requested; any other value returns false. If reading the flag fails, it also
-                // returns true and translation carries on.
+                // IsCancel returns true when the helper's bCancel is 0, meaning the Cancel button
+                // was pressed; any other value returns false and translation carries on. If
+                // reading the flag fails, it also returns true and translation stops.
                 bRet = fVBAHelper.bCancel == 0 ? true : false;
             }
             catch
@@ -1338,7 +1354,7 @@ namespace AddinCommonLibrary
                 string helpFile;
 
                 RegistryKey rk = Registry.LocalMachine.OpenSubKey(fHelpInfoKey);
-                string strFolder = (string)rk.GetValue(fHelpInfoName);
+                string strFolder = rk.GetValue(fHelpInfoName).ToString();
                 // The file name is appended with no separator, so it must start with a backslash,
                 // for example "\guide.chm". A missing key or value throws and returns false.
                 helpFile = strFolder + @"\AddinFiles" + file;
