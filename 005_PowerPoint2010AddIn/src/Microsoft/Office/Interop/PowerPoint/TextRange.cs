@@ -1,7 +1,6 @@
 namespace Microsoft.Office.Interop.PowerPoint
 {
     [System.Runtime.InteropServices.ComImport()]
-	[System.Runtime.InteropServices.TypeIdentifier]
 	[System.Runtime.InteropServices.Guid("9149348F-5A91-11CF-8700-00AA0060263B")]
     [System.Reflection.DefaultMember("Text")]
     public interface TextRange : Collection, System.Collections.IEnumerable
