@@ -18,3 +18,21 @@ namespace Microsoft.Office.Core
         msoTable = 19
     }
 }
+
+namespace Microsoft.Office.Core
+{
+    public interface IRibbonExtensibility
+    {
+        string GetCustomUI(string RibbonID);
+    }
+
+    public interface IRibbonUI
+    {
+        void InvalidateControl(string ControlID);
+    }
+
+    public interface IRibbonControl
+    {
+        string Id { get; }
+    }
+}

@@ -1,12 +1,26 @@
 using System.Linq;
 using System.Windows.Forms;
 using Microsoft.Win32;
+using TestSupport;
 using Xunit;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
 
 namespace AddinCommonLibrary.Tests
 {
     public class CommonLibraryTests
     {
+        // As a ribbon starts the library.
+        private static CommonLibrary Start(Engine e)
+        {
+            CommonLibrary lib = new CommonLibrary();
+            lib.LoadEngineStatus(e.Subkey);
+            lib.InitializeEngines(false);
+            lib.InitializeStyles();
+            lib.InitializeLookupDictionary();
+            return lib;
+        }
+
         private static string Menu(string callbacks, params string[] idsAndLabels)
         {
             string items = "";
@@ -23,7 +37,7 @@ namespace AddinCommonLibrary.Tests
             using (Engine e = new Engine())
             {
                 e.Write("pairs.txt");
-                CommonLibrary lib = e.Start();
+                CommonLibrary lib = Start(e);
                 Assert.Equal(0, lib.EnginePairCount);
                 Assert.Equal("", lib.CurrentEnginePair);
                 Assert.False(lib.EngineAvailable);
@@ -38,7 +52,7 @@ namespace AddinCommonLibrary.Tests
             using (Engine e = new Engine())
             {
                 e.Write("pairs.txt", "Japanese to English\t1");
-                CommonLibrary lib = e.Start();
+                CommonLibrary lib = Start(e);
                 Assert.Equal("Japanese to English", lib.CurrentEnginePair);
                 Assert.Equal("English", lib.CurrentEngineTarget);
                 Assert.Equal(Menu("EnginePair", "XM8_EnginePair_00", "日本語→英語"), lib.GetEnginePairDynamicMenuString());
@@ -52,7 +66,7 @@ namespace AddinCommonLibrary.Tests
             using (Engine e = new Engine())
             {
                 e.Write("pairs.txt", "English to Japanese\t0", "Japanese to English\t1");
-                CommonLibrary lib = e.Start();
+                CommonLibrary lib = Start(e);
                 Assert.Equal("Japanese to English", lib.CurrentEnginePair);
                 Assert.Equal("日本語→英語", lib.GetSelectEnginePairMenuLabel());
                 Assert.True(lib.GetEnginePairToggleButtonPressed("XM8_EnginePair_01"));
@@ -68,7 +82,7 @@ namespace AddinCommonLibrary.Tests
                 e.Write("pairs.txt", "English to Japanese\t0", "Japanese to English\t1", "English to Chinese\t1");
                 e.Write("languages.txt", "English\t英語", "Japanese\t日本語", "Chinese\t中国語");
                 e.Write("styles.txt", "English to Chinese\tGeneral\t一般");
-                CommonLibrary lib = e.Start();
+                CommonLibrary lib = Start(e);
                 Assert.Equal("English to Chinese", lib.CurrentEnginePair);
                 Assert.Equal(Menu("EngineSource", "XM8_EngineSource_00", "英語", "XM8_EngineSource_01", "日本語"), lib.GetEngineSourceDynamicMenuString());
                 Assert.Equal(Menu("EngineTarget", "XM8_EngineTarget_00", "日本語", "XM8_EngineTarget_01", "英語", "XM8_EngineTarget_02", "中国語"), lib.GetEngineTargetDynamicMenuString());
@@ -83,7 +97,7 @@ namespace AddinCommonLibrary.Tests
         {
             using (Engine e = new Engine())
             {
-                CommonLibrary lib = e.Start();
+                CommonLibrary lib = Start(e);
                 Assert.Equal(Menu("EngineStyle", "XM8_LookupDictionary_00", "一般", "XM8_LookupDictionary_01", "医学"), lib.GetEngineStyleDynamicMenuString());
                 Assert.Equal(Menu("LookupDictionary", "XM8_LookupDictionary_00", "医学辞典", "XM8_LookupDictionary_01", "一般辞典"), lib.GetLookupDynamicMenuString());
 
@@ -111,7 +125,7 @@ namespace AddinCommonLibrary.Tests
             {
                 e.Write("pairs.txt", "English to Japanese\t1", "Japanese to English\t1", "English to Chinese\t1");
                 e.Write("styles.txt", "English to Japanese\tGeneral\t一般", "English to Chinese\tGeneral\t一般");
-                CommonLibrary lib = e.Start();
+                CommonLibrary lib = Start(e);
 
                 lib.OnEngineTargetToggleButtonClicked("XM8_EngineTarget_02");
                 Assert.Equal("English to Chinese", lib.CurrentEnginePair);
@@ -133,7 +147,7 @@ namespace AddinCommonLibrary.Tests
         {
             using (Engine e = new Engine())
             {
-                CommonLibrary lib = e.Start();
+                CommonLibrary lib = Start(e);
                 Assert.Equal("The 心不全 患者 has a 心臓.", lib.SyncTranslate("The heart failure patient has a heart."));
                 Assert.Equal("", lib.SyncTranslate(""));
                 Assert.Equal("", lib.SyncTranslate(null));
@@ -146,14 +160,14 @@ namespace AddinCommonLibrary.Tests
         {
             using (Engine e = new Engine())
             {
-                CommonLibrary lib = e.Start();
+                CommonLibrary lib = Start(e);
                 Assert.True(lib.ShowCancelDialog());
                 Form dialog = Application.OpenForms.Cast<Form>().Single();
-                Assert.Contains("英語→日本語", Engine.Texts(dialog));
+                Assert.Contains("英語→日本語", OfficeHost.Host.Texts(dialog));
                 Assert.False(lib.IsCancel());
                 Assert.False(lib.IsTranslationOK());
 
-                ((Button)dialog.AcceptButton).PerformClick();
+                dialog.Invoke((System.Action)((Button)dialog.AcceptButton).PerformClick);
                 Assert.True(lib.IsCancel());
                 Assert.True(lib.HideCancelDialog());
                 Assert.Empty(Application.OpenForms);
@@ -166,14 +180,14 @@ namespace AddinCommonLibrary.Tests
         {
             using (Engine e = new Engine())
             {
-                CommonLibrary lib = e.Start();
+                CommonLibrary lib = Start(e);
                 lib.OnEnginePairToggleButtonClicked("XM8_EnginePair_01");
                 lib.InitializeStyles();
                 lib.OnEngineStyleToggleButtonClicked("XM8_LookupDictionary_01");
                 lib.OnLookupDictionaryToggleButtonClicked("XM8_LookupDictionary_01");
                 lib.SaveEngineStatus(e.Subkey);
 
-                CommonLibrary next = e.Start();
+                CommonLibrary next = Start(e);
                 Assert.Equal("Japanese to English", next.CurrentEnginePair);
                 Assert.True(next.GetEnginePairToggleButtonPressed("XM8_EnginePair_01"));
                 Assert.Equal("Medical", next.CurrentEngineStyle);
@@ -188,7 +202,7 @@ namespace AddinCommonLibrary.Tests
             using (Engine e = new Engine())
             using (RegistryKey key = Registry.LocalMachine.CreateSubKey(@"SOFTWARE\DalleTia_Corp\XMedicalV8"))
             {
-                CommonLibrary lib = e.Start();
+                CommonLibrary lib = Start(e);
                 key.SetValue("InstallFolder", e.Folder);
                 Assert.True(lib.LaunchHtmlHelp(@"\help.chm", "index.htm"));
                 key.DeleteValue("InstallFolder");
@@ -201,7 +215,7 @@ namespace AddinCommonLibrary.Tests
         {
             using (Engine e = new Engine())
             {
-                CommonLibrary lib = e.Start();
+                CommonLibrary lib = Start(e);
                 Assert.True(lib.LaunchTranslationViewer("heart"));
                 Assert.True(lib.LaunchTranslationViewerQT("heart", 2));
                 Assert.True(lib.LaunchDictionaryViewer("heart"));
@@ -227,10 +241,10 @@ namespace AddinCommonLibrary.Tests
         {
             using (Engine e = new Engine())
             {
-                CommonLibrary lib = e.Start();
+                CommonLibrary lib = Start(e);
                 lib.OnEngineStyleToggleButtonClicked("XM8_LookupDictionary_01");
                 string texts = Engine.Answer(() => lib.LaunchStyleManager(""), form => form.Close());
-                Assert.Contains("|  一般|* 医学", texts);
+                Assert.Contains("|   一般 | * 医学", texts);
             }
         }
 
@@ -239,7 +253,7 @@ namespace AddinCommonLibrary.Tests
         {
             using (Engine e = new Engine())
             {
-                CommonLibrary lib = e.Start();
+                CommonLibrary lib = Start(e);
                 Engine.Answer(() => lib.LaunchFontSetup(), form =>
                 {
                     TextBox[] boxes = form.Controls.OfType<TextBox>().ToArray();
@@ -258,7 +272,7 @@ namespace AddinCommonLibrary.Tests
         {
             using (Engine e = new Engine())
             {
-                CommonLibrary lib = e.Start();
+                CommonLibrary lib = Start(e);
                 Assert.False(lib.IsGroup("Word"));
                 Engine.Answer(() => lib.LaunchGroupSetup("Word"), form =>
                 {
@@ -275,7 +289,7 @@ namespace AddinCommonLibrary.Tests
         {
             using (Engine e = new Engine())
             {
-                Assert.True(e.Start().GetFromTA(out string text));
+                Assert.True(Start(e).GetFromTA(out string text));
                 Assert.Equal("", text);
             }
         }
