@@ -23,17 +23,19 @@ namespace OfficeHost
         public Action<Form> Answer;
         public readonly string Kind;
         public readonly object Application;
+        private readonly Func<string> fShow;
         public readonly AddInBase AddIn;
         public IRibbonExtensibility Ribbon;
         public XElement UI { get; private set; }
         private XElement fOpenMenu = new XElement("menu");
         private readonly Timer fDialogs = new Timer { Interval = 50 };
 
-        private Host(string kind, object application, Type addInType, TextWriter output)
+        private Host(string kind, object application, Func<string> show, Type addInType, TextWriter output)
         {
             Out = output;
             Kind = kind;
             Application = application;
+            fShow = show;
             Factory factory = kind == "word" ? new Microsoft.Office.Tools.Word.ApplicationFactory() : new Factory();
             AddIn = (AddInBase)Activator.CreateInstance(addInType, factory, this);
             fDialogs.Tick += (sender, e) => CloseDialogs();
@@ -44,8 +46,9 @@ namespace OfficeHost
         public static Host Start(Assembly addIn, string kind, string document, TextWriter output = null)
         {
             XElement root = XElement.Parse(document, LoadOptions.PreserveWhitespace);
-            object application = kind == "word" ? WordDocument.Load(root).Application : null;
-            Host host = new Host(kind, application, addIn.GetTypes().First(t => t.IsDefined(typeof(StartupObjectAttribute), false)), output ?? Console.Out);
+            Func<string> show;
+            object application = kind == "word" ? WordDocument.Load(root, out show) : (object)PowerPointDocument.Load(root, out show);
+            Host host = new Host(kind, application, show, addIn.GetTypes().First(t => t.IsDefined(typeof(StartupObjectAttribute), false)), output ?? Console.Out);
             host.Call("Initialize");
             host.Call("InitializeDataBindings");
             host.Call("FinishInitialization");
@@ -181,7 +184,7 @@ namespace OfficeHost
 
         public string Show()
         {
-            return WordDocument.Save(((Microsoft.Office.Interop.Word.Application)Application).ActiveDocument);
+            return fShow();
         }
 
         // Prints each modal dialog that is open, then answers or closes it, as a user would.

@@ -2,6 +2,7 @@
 // <word font="MS Mincho" size="10.5" protection="-1"> with <p> paragraphs holding text, runs
 // <r font= size= b="1" i="1" h="1">, <br/> (manual line break), <tab/>, and the selection as
 // <start/> and <end/> (a caret when <end/> is left out).
+using System;
 using System.Linq;
 using System.Xml.Linq;
 using Microsoft.Office.Interop.Word;
@@ -11,7 +12,7 @@ namespace OfficeHost
 {
     public static class WordDocument
     {
-        public static Document Load(XElement root)
+        public static Application Load(XElement root, out Func<string> show)
         {
             Document document = new Document { ProtectionType = (WdProtectionType)((int?)root.Attribute("protection") ?? -1) };
             CharFormat format = Format(root, new CharFormat());
@@ -24,7 +25,8 @@ namespace OfficeHost
             document.Selection.Start = selection[0] < 0 ? 0 : selection[0];
             document.Selection.End = selection[1] < 0 ? document.Selection.Start : selection[1];
             new Range(document, document.Selection.Start, document.Selection.End).Select();
-            return document;
+            show = () => Save(document);
+            return document.Application;
         }
 
         private static void Add(Document document, XElement element, CharFormat format, int[] selection)

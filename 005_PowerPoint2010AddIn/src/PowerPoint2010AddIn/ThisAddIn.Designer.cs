@@ -4,6 +4,17 @@ namespace PowerPoint2010AddIn {
    [System.Security.Permissions.PermissionSetAttribute(System.Security.Permissions.SecurityAction.Demand, Name = "FullTrust")]
    public sealed partial class ThisAddIn : Microsoft.Office.Tools.AddInBase {
 
+      internal Microsoft.Office.Tools.CustomTaskPaneCollection CustomTaskPanes;
+
+      internal Microsoft.Office.Interop.PowerPoint.Application Application;
+
+      [System.Diagnostics.DebuggerNonUserCodeAttribute()]
+      [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Never)]
+      public ThisAddIn(Microsoft.Office.Tools.Factory factory, System.IServiceProvider serviceProvider) :
+            base(factory, serviceProvider, "AddIn", "ThisAddIn") {
+         Globals.Factory = factory;
+      }
+
       [System.Diagnostics.DebuggerNonUserCodeAttribute()]
       [System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Tools.Office.ProgrammingModel.dll", "10.0.0.0")]
       [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Never)]
@@ -118,6 +129,44 @@ namespace PowerPoint2010AddIn {
       protected override void OnShutdown() {
          this.CustomTaskPanes.Dispose();
          base.OnShutdown();
+      }
+   }
+
+   [System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Tools.Office.ProgrammingModel.dll", "10.0.0.0")]
+   [System.Diagnostics.DebuggerNonUserCodeAttribute()]
+   internal sealed partial class Globals {
+
+      private static ThisAddIn _ThisAddIn;
+
+      private static Microsoft.Office.Tools.Factory _factory;
+
+      private Globals() {
+      }
+
+      internal static ThisAddIn ThisAddIn {
+         get {
+            return _ThisAddIn;
+         }
+         set {
+            if (_ThisAddIn == null) {
+               _ThisAddIn = value;
+            } else {
+               throw new System.NotSupportedException();
+            }
+         }
+      }
+
+      internal static Microsoft.Office.Tools.Factory Factory {
+         get {
+            return _factory;
+         }
+         set {
+            if (_factory == null) {
+               _factory = value;
+            } else {
+               throw new System.NotSupportedException();
+            }
+         }
       }
    }
 }

@@ -7,6 +7,21 @@ using OfficeHelperLibrary;
 namespace PowerPoint2010AddIn {
    public partial class ThisAddIn {
 
+      private const string ralnonoAddinName = "DalleTia Medical 2015 for PowerPoint";
+      // Registry subkey under which LoadSettings and ThisAddIn_Shutdown keep the engine choices.
+      private const string fRegistrySubkey = "PowerPoint";
+      private const string fHtmlHelpFile = @"\XMedicalAddin.chm";
+      private const string fHelpContents = "html/office/powerpoint/item_2010.htm";
+      // The manual line break (vertical tab), as OfficeHelperLib's ralnonoCodeCR.
+      private const char RALNONOCodeCR = (char)0xB;
+
+      private PowerPointRibbon ribbon;
+      private AddinCommonLibrary.CommonLibrary AddinLib;
+      private OfficeHelperLib fOfficeHelper;
+      private int fGlobalErrorId;
+      private string m_strSrcFont;
+      private string m_strDstFont;
+
       /// <summary>
       /// Builds the ribbon only once. AddinLib is assigned before PowerPointRibbon is constructed,
       /// so the ribbon can reach it from its constructor. Any exception is swallowed and null is
@@ -316,11 +331,12 @@ namespace PowerPoint2010AddIn {
                         return false;
                      }
                      thisTextRange.Replace(iniStr, newStr, rangeStart - iBias1, Office.MsoTriState.msoFalse, Office.MsoTriState.msoFalse);
+                     // Characters is 1-based while rangeStart is a 0-based string index.
                      TextRange xlatedTextRange;
                      if (bInsert) {
-                        xlatedTextRange = thisTextRange.Characters(rangeStart + iniStr.Length + 1, xlatedStr.Length);
+                        xlatedTextRange = thisTextRange.Characters(rangeStart + iniStr.Length + 2, xlatedStr.Length);
                      } else {
-                        xlatedTextRange = thisTextRange.Characters(rangeStart, newStr.Length);
+                        xlatedTextRange = thisTextRange.Characters(rangeStart + 1, newStr.Length);
                      }
                      // The destination font is applied only when the range reports an empty font
                      // name. A font name already set on the range is left as it is.
@@ -371,9 +387,9 @@ namespace PowerPoint2010AddIn {
             thisTextRange.Replace(iniStr, newStr, rangeStart - iBias1, Office.MsoTriState.msoFalse, Office.MsoTriState.msoFalse);
             TextRange xlatedTextRange;
             if (!bInsert) {
-               xlatedTextRange = thisTextRange.Characters(rangeStart, newStr.Length);
+               xlatedTextRange = thisTextRange.Characters(rangeStart + 1, newStr.Length);
             } else {
-               xlatedTextRange = thisTextRange.Characters(rangeStart + iniStr.Length + 1, xlatedStr.Length);
+               xlatedTextRange = thisTextRange.Characters(rangeStart + iniStr.Length + 2, xlatedStr.Length);
             }
             if (xlatedTextRange.Font.Name == "") {
                xlatedTextRange.Font.Name = m_strDstFont;
