@@ -144,5 +144,48 @@ namespace Microsoft.Office.Tools.Ribbon
         public RibbonCollectionBase(RibbonFactory factory)
         {
         }
+
+        // The ribbons of one explorer or inspector; the add-in's ribbons are the same for each.
+        public T GetRibbonContextCollection<T>(object context)
+        {
+            return (T)(object)this;
+        }
+    }
+}
+
+namespace Microsoft.Office.Tools.Outlook
+{
+    public class Factory : Microsoft.Office.Tools.Factory
+    {
+    }
+
+    public interface IFormRegion
+    {
+    }
+
+    public class FormRegionCollectionBase
+    {
+        public FormRegionCollectionBase(System.Collections.Generic.IList<IFormRegion> list)
+        {
+        }
+    }
+
+    // An Outlook add-in has no form regions here.
+    public class OutlookAddInBase : AddInBase
+    {
+        public OutlookAddInBase(Factory factory, IServiceProvider serviceProvider, string primaryCookie, string identifier)
+            : base(factory, serviceProvider, primaryCookie, identifier)
+        {
+        }
+
+        public System.Collections.Generic.IList<IFormRegion> GetFormRegions()
+        {
+            return new System.Collections.Generic.List<IFormRegion>();
+        }
+
+        public object GetFormRegions(object window, Type formRegionCollectionType)
+        {
+            return Activator.CreateInstance(formRegionCollectionType, GetFormRegions());
+        }
     }
 }

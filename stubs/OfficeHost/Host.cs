@@ -36,7 +36,8 @@ namespace OfficeHost
             Kind = kind;
             Application = application;
             fShow = show;
-            Factory factory = kind == "word" ? new Microsoft.Office.Tools.Word.ApplicationFactory() : new Factory();
+            Factory factory = kind == "word" ? new Microsoft.Office.Tools.Word.ApplicationFactory()
+                : kind == "outlook" ? new Microsoft.Office.Tools.Outlook.Factory() : new Factory();
             AddIn = (AddInBase)Activator.CreateInstance(addInType, factory, this);
             fDialogs.Tick += (sender, e) => CloseDialogs();
             fDialogs.Start();
@@ -47,7 +48,8 @@ namespace OfficeHost
         {
             XElement root = XElement.Parse(document, LoadOptions.PreserveWhitespace);
             Func<string> show;
-            object application = kind == "word" ? WordDocument.Load(root, out show) : (object)PowerPointDocument.Load(root, out show);
+            object application = kind == "word" ? WordDocument.Load(root, out show)
+                : kind == "outlook" ? OutlookDocument.Load(root, out show) : (object)PowerPointDocument.Load(root, out show);
             Host host = new Host(kind, application, show, addIn.GetTypes().First(t => t.IsDefined(typeof(StartupObjectAttribute), false)), output ?? Console.Out);
             host.Call("Initialize");
             host.Call("InitializeDataBindings");
@@ -62,9 +64,18 @@ namespace OfficeHost
             return kind == "word" ? "Microsoft.Word.Document" : kind == "powerpoint" ? "Microsoft.PowerPoint.Presentation" : "Microsoft.Outlook.Explorer";
         }
 
+        // Runs a step of the add-in's life; one that throws is printed, as Office logs it.
         private object Call(string method, params object[] args)
         {
-            return typeof(AddInBase).GetMethod(method, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(AddIn, args);
+            try
+            {
+                return typeof(AddInBase).GetMethod(method, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(AddIn, args);
+            }
+            catch (TargetInvocationException e)
+            {
+                Out.WriteLine(method + " threw " + e.InnerException.GetType().Name + ": " + e.InnerException.Message);
+                return null;
+            }
         }
 
         public object GetService(Type serviceType)
@@ -102,7 +113,8 @@ namespace OfficeHost
             }
             try
             {
-                return Ribbon.GetType().GetMethods().First(m => m.Name == name && m.GetParameters().Length == args.Length).Invoke(Ribbon, args);
+                // Names are matched without regard to case, as Office's IDispatch calls find them.
+                return Ribbon.GetType().GetMethods().First(m => string.Equals(m.Name, name, StringComparison.OrdinalIgnoreCase) && m.GetParameters().Length == args.Length).Invoke(Ribbon, args);
             }
             catch (TargetInvocationException e)
             {

@@ -1,6 +1,7 @@
 // Stand-in for Word: reads and prints a Word document of the host runner. The format:
 // <word font="MS Mincho" size="10.5" protection="-1"> with <p> paragraphs holding text, runs
-// <r font= size= b="1" i="1" h="1">, <br/> (manual line break), <tab/>, and the selection as
+// <r font= size= b="1" i="1" h="1">, <br/> (manual line break), <tab/>, <lf/> (a line feed,
+// which the add-ins type from a translation's CR LF), and the selection as
 // <start/> and <end/> (a caret when <end/> is left out).
 using System;
 using System.Linq;
@@ -49,7 +50,7 @@ namespace OfficeHost
                 }
                 else
                 {
-                    document.Store.Append(name == "br" ? "\v" : "\t", format);
+                    document.Store.Append(name == "br" ? "\v" : name == "lf" ? "\n" : "\t", format);
                 }
             }
         }
@@ -89,7 +90,7 @@ namespace OfficeHost
                 }
                 char c = store.Text[i];
                 CharFormat f = store.Formats[i];
-                object content = c == '\v' ? new XElement("br") : c == '\t' ? new XElement("tab") : (object)c.ToString();
+                object content = c == '\v' ? new XElement("br") : c == '\t' ? new XElement("tab") : c == '\n' ? new XElement("lf") : (object)c.ToString();
                 XElement run = new XElement("r", new XAttribute("font", f.Name), new XAttribute("size", f.Size),
                     f.Bold != 0 ? new XAttribute("b", 1) : null,
                     f.Italic != 0 ? new XAttribute("i", 1) : null,

@@ -74,14 +74,18 @@ namespace TestSupport
             {
                 while (!done && texts == null)
                 {
-                    Form form = Application.OpenForms.Cast<Form>().FirstOrDefault(which ?? (f => f.Modal));
-                    if (form != null)
+                    Form form = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.IsHandleCreated && (which ?? (g => g.Modal))(f));
+                    try
                     {
-                        form.Invoke((Action)(() =>
+                        form?.Invoke((Action)(() =>
                         {
                             texts = Host.Texts(form);
                             answer(form);
                         }));
+                    }
+                    catch (InvalidOperationException)
+                    {
+                        // The form went away or is not shown yet: look again.
                     }
                     Thread.Sleep(1);
                 }

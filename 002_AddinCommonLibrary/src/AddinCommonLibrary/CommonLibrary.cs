@@ -1286,10 +1286,18 @@ namespace AddinCommonLibrary
         }
 
         /// <summary>
-        /// Speech launch performs no action and always reports success.
+        /// Launches the agent to read the text aloud, with the plain mode 0 where pinyin uses 2.
         /// </summary>
         public bool LaunchAddinSpeech(string s)
         {
+            try
+            {
+                this.fXlateHelper.LaunchKoryaApplet(fProgID_Agent, 0, s, this.fEnginePair);
+            }
+            catch
+            {
+                return false;
+            }
             return true;
         }
 

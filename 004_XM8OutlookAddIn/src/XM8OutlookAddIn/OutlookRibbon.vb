@@ -31,21 +31,8 @@ Partial Public Class OutlookRibbon
     Private Const fEDXBrowserItemID As String = "XM8_EDXBrowser"
     Private Const fStyleManagerItemID As String = "XM8_StyleManager"
 
-    Private Const ERROR_NO_SELITEM As String = "翻訳するアイテムを選択してください。"
-    Private Const ERROR_NO_SELTEXT As String = "翻訳するテキストを選択してください。"
-    Private Const ERROR_NOT_ITEMS As String = "複数のアイテムを同時に翻訳することはできません。"
-    Private Const ERROR_NOT_TRANS_ITEM As String = "メッセージ,RSS,投稿,予定,連絡先,仕事,メモ以外は翻訳できません。"
-    Private Const ERROR_NOT_TRANS_TEXT As String = "テキスト形式かリッチテキスト形式以外のテキストは翻訳できません。"
-    Private Const ERROR_TRANSLATION As String = "翻訳に失敗しました。"
-    Private Const ERROR_EXECUTE_ As String = "の起動に失敗しました。"
-    Private Const ERROR_SHOW_ As String = "の表示に失敗しました。"
-    Private Const ERROR_NO_SELITEM_SP As String = "読み上げるアイテムを選択してください。"
-    Private Const ERROR_NOT_SPEECH_TEXT As String = "テキスト形式かリッチテキスト形式以外のテキストは読み上げ／Pinyin表示できません。"
-    Private Const ERROR_NOT_SPEECH_ITEMS As String = "複数のアイテムを同時に読み上げ／Pinyin表示することはできません。"
-
-    Private Const AddinName As String = "DalleTia Medical 2015 for Outlook"
-
     Dim ribbon As IRibbonUI
+    Private fThisAddin As ThisAddIn
 
     ''' <summary>
     ''' Settings are loaded before engines, styles and the lookup dictionary are initialized. Engine
@@ -382,12 +369,12 @@ Partial Public Class OutlookRibbon
     End Sub
 
     Public Sub OnTranslationOverwrite(ByVal control As Office.IRibbonControl)
-        ' When overwriting is not allowed, the translation viewer opens instead, with the argument
-        ' "2". Insert uses "1" for the same fallback.
+        ' When overwriting is not allowed, the selected text goes to the quick viewer instead, with
+        ' mode 2 (translation only). Insert uses mode 1 (both) for the same fallback.
         If (GetTranslationOverwriteEnabled()) Then
             fThisAddin.TranslationOverwrite()
         Else
-            fThisAddin.LaunchTranslationViewer2(CStr(2))
+            fThisAddin.LaunchTranslationViewerQT(2)
         End If
     End Sub
 
@@ -404,7 +391,7 @@ Partial Public Class OutlookRibbon
         If (GetTranslationInsertEnabled()) Then
             fThisAddin.TranslationInsert()
         Else
-            fThisAddin.LaunchTranslationViewer2(CStr(1))
+            fThisAddin.LaunchTranslationViewerQT(1)
         End If
     End Sub
 

@@ -14,6 +14,7 @@ Partial Friend NotInheritable Class Globals
         MyBase.New()
     End Sub
 
+    Private Shared _ThisAddIn As ThisAddIn
     Private Shared _factory As Microsoft.Office.Tools.Outlook.Factory
     Private Shared _ThisRibbonCollection As ThisRibbonCollection
     Private Shared _ThisFormRegionCollection As ThisFormRegionCollection

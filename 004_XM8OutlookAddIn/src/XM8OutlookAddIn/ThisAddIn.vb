@@ -636,7 +636,7 @@ Partial Public NotInheritable Class ThisAddIn
 
         GetSelectedText = ""
         If (Me.Application.Inspectors.Item(1).WordEditor.Application.ActiveDocument Is Nothing) Then
-            MsgBox(ERROR_NO_TEXT, MsgBoxStyle.Information, AddinName)
+            MsgBox(ERROR_NO_SELTEXT, MsgBoxStyle.Information, AddinName)
             Exit Function
         End If
 
@@ -644,7 +644,7 @@ Partial Public NotInheritable Class ThisAddIn
         myWordApp = Me.Application.Inspectors.Item(1).WordEditor.Application
 
         If myWordApp.Selection.Text.Length() = 0 Then
-            MsgBox(ERROR_NO_TEXT, MsgBoxStyle.Information, AddinName)
+            MsgBox(ERROR_NO_SELTEXT, MsgBoxStyle.Information, AddinName)
             Exit Function
         End If
 
@@ -1295,7 +1295,7 @@ L0:
 
         Dim myWordApp As Word.Application = Application.Inspectors(1).WordEditor.Application
         If myWordApp.Selection.Text.Length = 0 Then
-            MsgBox(ERROR_NO_TEXT, MsgBoxStyle.Information, AddinName)
+            MsgBox(ERROR_NO_SELTEXT, MsgBoxStyle.Information, AddinName)
             Exit Function
         End If
 
@@ -1589,6 +1589,16 @@ L1:
     Public Function LaunchTranslationViewer2(ByVal txt As String) As Boolean
 
         Return AddinLib.LaunchTranslationViewer(txt)
+
+    End Function
+
+    ''' <summary>
+    ''' The selected text to the quick viewer: mode 2 for the translation only, 1 for both.
+    ''' </summary>
+    Public Function LaunchTranslationViewerQT(ByVal int As Integer) As Boolean
+
+        Dim txt As String = GetSelectedText()
+        Return AddinLib.LaunchTranslationViewerQT(txt, int)
 
     End Function
 
