@@ -74,9 +74,9 @@ namespace TestSupport
             {
                 while (!done && texts == null)
                 {
-                    Form form = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.IsHandleCreated && (which ?? (g => g.Modal))(f));
                     try
                     {
+                        Form form = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.IsHandleCreated && (which ?? (g => g.Modal))(f));
                         form?.Invoke((Action)(() =>
                         {
                             texts = Host.Texts(form);
@@ -85,7 +85,7 @@ namespace TestSupport
                     }
                     catch (InvalidOperationException)
                     {
-                        // The form went away or is not shown yet: look again.
+                        // The forms changed, or the form went away or is not shown yet: look again.
                     }
                     Thread.Sleep(1);
                 }

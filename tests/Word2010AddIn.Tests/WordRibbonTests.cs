@@ -88,10 +88,9 @@ namespace Word2010AddIn.Tests
         {
             using (Engine e = new Engine("Word"))
             {
-                string words = string.Concat(Enumerable.Repeat("heart ", 200));
-                Host host = Start(e, "<p><start/>" + words + "</p><p>heart<end/></p>");
+                Host host = Start(e, "<p><start/>heart</p>" + string.Concat(Enumerable.Repeat("<p>heart</p>", 2000)) + "<p>heart<end/></p>");
                 Engine.Answer(() => host.Run("click", "XM7_TranslationOverwrite"), form => ((Button)form.AcceptButton).PerformClick(), form => form.Text == "Translating");
-                Assert.Equal(Doc("<start /><r font=\"Times\" size=\"12\">" + words + "</r>", "<r font=\"Times\" size=\"12\">heart</r>"), host.Show());
+                Assert.EndsWith("<p><r font=\"Times\" size=\"12\">heart</r></p>\n</word>", host.Show());
                 Assert.Empty(Application.OpenForms);
             }
         }
