@@ -200,8 +200,7 @@ namespace Microsoft.Office.Interop.Word
 
         private List<CharFormat> Formats()
         {
-            List<CharFormat> formats = fRange.fDocument.Store.FormatsOf(fRange.fSpan).ToList();
-            return fTyping != null && fRange.Start == fRange.End ? new List<CharFormat> { fTyping } : formats;
+            return fTyping != null && fRange.Start == fRange.End ? new List<CharFormat> { fTyping } : fRange.fDocument.Store.FormatsOf(fRange.fSpan).ToList();
         }
 
         private void Set(System.Action<CharFormat> set)
@@ -234,7 +233,11 @@ namespace Microsoft.Office.Interop.Word
         // "" where the range mixes fonts, as Word gives it.
         public string Name
         {
-            get => Formats().Select(f => f.Name).Distinct().Count() == 1 ? Formats()[0].Name : "";
+            get
+            {
+                List<string> names = Formats().Select(f => f.Name).Distinct().ToList();
+                return names.Count == 1 ? names[0] : "";
+            }
             set => Set(f => f.Name = value);
         }
 

@@ -391,9 +391,10 @@ namespace AddinCommonLibrary
                     // fCurrentEngineStyle is reset to 0 on pair changes but not on load, so the
                     // stored style name sets the index when the pair has it; a style loaded from
                     // the registry is then kept rather than replaced by the style at index 0.
-                    if (Array.IndexOf(fEngineStyles, fEngineStyle) != -1)
+                    int savedStyle = Array.IndexOf(fEngineStyles, fEngineStyle);
+                    if (savedStyle != -1)
                     {
-                        fCurrentEngineStyle = Array.IndexOf(fEngineStyles, fEngineStyle);
+                        fCurrentEngineStyle = savedStyle;
                     }
                     if (fCurrentEngineStyle < fEngineStyles.Length)
                     {
