@@ -86,6 +86,10 @@ namespace OfficeHost
         public void InvalidateControl(string ControlID)
         {
             Out.WriteLine("InvalidateControl " + ControlID);
+            // Office asks the control again for its label and its enabled state.
+            XElement control = UI.Descendants().FirstOrDefault(e => (string)e.Attribute("id") == ControlID);
+            Callback((string)control?.Attribute("getLabel"), new Control { Id = ControlID });
+            Callback((string)control?.Attribute("getEnabled"), new Control { Id = ControlID });
         }
 
         private void LoadUI(string ribbonId)
@@ -151,6 +155,12 @@ namespace OfficeHost
         {
             XElement control = step == "ui" || step == "show" ? null : Find(id);
             Control ribbonControl = new Control { Id = id };
+            // Office runs no action of a control while its getEnabled says false.
+            if ((step == "click" || step == "pick") && false.Equals(Callback((string)control?.Attribute("getEnabled"), ribbonControl)))
+            {
+                Out.WriteLine(id + " is disabled");
+                return;
+            }
             switch (step)
             {
                 case "ui":

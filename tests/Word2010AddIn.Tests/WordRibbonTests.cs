@@ -121,7 +121,8 @@ namespace Word2010AddIn.Tests
                 host.Run("pick", "XM8_EnginePair_01");
                 host.Run("state", "XM7_TranslationOverwrite");
                 string printed = e.Out.ToString();
-                Assert.Contains("InvalidateControl XM7_SelectEnginePair\nInvalidateControl XM7_SelectEngineStyle\nInvalidateControl XM7_TranslationOverwrite\n", printed.Replace("\r", ""));
+                Assert.Contains("InvalidateControl XM7_SelectEnginePair InvalidateControl XM7_SelectEngineStyle InvalidateControl XM7_TranslationOverwrite ",
+                    string.Concat(printed.Split('\n').Where(line => line.StartsWith("InvalidateControl")).Select(line => line.Trim() + " ")));
                 Assert.Contains("InvalidateControl XM7_StyleManager", printed);
                 Assert.Contains("enabled: False", printed);
             }
