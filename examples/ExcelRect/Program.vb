@@ -4,11 +4,17 @@ Imports Excel = Microsoft.Office.Interop.Excel
 ' Usage: ExcelRect.exe <sheet.csv> <selection address, such as B3:E10>
 Module Program
 
-    Sub Main(ByVal args As String())
+    Function Main(ByVal args As String()) As Integer
 
         Dim app As New Excel.Application()
         Dim sheet As Excel.Worksheet = app.Workbooks.Open(args(0)).ActiveSheet
-        Dim selection As Excel.Range = sheet.Range(args(1))
+        Dim selection As Excel.Range
+        Try
+            selection = sheet.Range(args(1))
+        Catch e As System.Runtime.InteropServices.COMException
+            Console.Error.WriteLine(e.Message)
+            Return 1
+        End Try
         Dim helper As New OfficeHelperLibrary.OfficeHelperLib()
         Dim startRow, startColumn, endRow, endColumn As Double
         Dim errorId As Long
@@ -20,7 +26,8 @@ Module Program
         If count > 0 Then
             Console.WriteLine("first cell: " & helper.GetExcelRange(selection, startRow, startColumn).Value)
         End If
+        Return 0
 
-    End Sub
+    End Function
 
 End Module

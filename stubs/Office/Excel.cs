@@ -4,6 +4,7 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using System.Runtime.InteropServices;
 using System.Text.RegularExpressions;
 
 namespace Microsoft.Office.Interop.Excel
@@ -67,16 +68,25 @@ namespace Microsoft.Office.Interop.Excel
 
         private static int[] ParseArea(string address)
         {
-            string[] ends = address.Split(':');
-            int[] first = ParseCell(ends[0]), last = ParseCell(ends[ends.Length - 1]);
+            int[][] ends = address.Split(':').Select(ParseCell).ToArray();
+            int[] first = ends[0], last = ends[ends.Length - 1];
+            // One end is a cell; two ends are both cells, both rows or both columns. Else Excel refuses it.
+            if (ends.Length > 2 || ends.Contains(null) || ends.Length == 1 && (first[0] == 0 || first[1] == 0)
+                || (first[0] == 0) != (last[0] == 0) || (first[1] == 0) != (last[1] == 0))
+            {
+                throw new COMException("The address \"" + address + "\" is not valid.", unchecked((int)0x800A03EC));
+            }
             return new[] { first[0] == 0 ? 1 : first[0], first[1] == 0 ? 1 : first[1], last[0] == 0 ? LastRow : last[0], last[1] == 0 ? LastColumn : last[1] };
         }
 
+        // Row and column of a cell, row or column; 0 for the part left out, null when malformed.
         private static int[] ParseCell(string cell)
         {
-            Match match = Regex.Match(cell.Replace("$", ""), "^([A-Z]*)([0-9]*)$");
-            int column = match.Groups[1].Value.Aggregate(0, (n, c) => n * 26 + c - 'A' + 1);
-            return new[] { match.Groups[2].Value.Length > 0 ? int.Parse(match.Groups[2].Value) : 0, column };
+            Match match = Regex.Match(cell.Replace("$", ""), "^([A-Za-z]{0,3})([0-9]{0,7})$");
+            int column = match.Groups[1].Value.ToUpperInvariant().Aggregate(0, (n, c) => n * 26 + c - 'A' + 1);
+            int row = match.Groups[2].Value.Length > 0 ? int.Parse(match.Groups[2].Value) : -1;
+            bool valid = match.Success && row != 0 && row <= LastRow && column <= LastColumn && (row > 0 || column > 0);
+            return valid ? new[] { Math.Max(row, 0), column } : null;
         }
 
         public Range UsedRange
