@@ -1,7 +1,7 @@
 // Stand-in for PowerPoint: reads and prints a presentation of the host runner. The format:
 // <powerpoint view="normal|slide|notes|outline|sorter"> (window="none": no presentation open)
 // holding <slide> elements of shapes: <textbox>, <autoshape>, <comment>, <placeholder> with <p>
-// paragraphs of text, runs <r font="...">, <br/> (line break), <lf/> (a "\n"); <picture/>; <table> of <row> of
+// paragraphs of text, runs <r font="...">, <br/> (line break), <lf/> (a "\n", none right after a break); <picture/>; <table> of <row> of
 // <cell>; <group> of shapes. The selection: selected="1" on shapes or else on slides, or
 // <start/> and <end/> in one shape's text (a caret when <end/> is left out).
 using System;
@@ -130,7 +130,8 @@ namespace OfficeHost
                     run.Name = (string)child.Attribute("font") ?? run.Name;
                     AddRuns(store, child, run, marks);
                 }
-                else
+                // A line feed right after a paragraph end or line break is part of that break, as PowerPoint reads CR LF.
+                else if (name == "br" || store.Text.Length == 0 || "\r\v".IndexOf(store.Text[store.Text.Length - 1]) < 0)
                 {
                     store.Append(name == "br" ? "\v" : "\n", format);
                 }
