@@ -97,7 +97,7 @@ namespace TranslationEngine
         {
             string line = string.Join("\t", fields.Select(f => Convert.ToString(f).Replace("\r", "\\r").Replace("\n", "\\n")));
             Console.WriteLine(line);
-            File.AppendAllText(Path.Combine(Folder, "engine.log"), line + Environment.NewLine, Encoding.UTF8);
+            File.AppendAllText(Path.Combine(Folder, "engine.log"), line + Environment.NewLine, new UTF8Encoding(false));
         }
 
         internal static object Setting(string name, object defaultValue)
