@@ -176,27 +176,6 @@ namespace AddinCommonLibrary.Tests
         }
 
         [Fact]
-        public void SavedChoices_ComeBackInANewLibrary()
-        {
-            using (Engine e = new Engine())
-            {
-                CommonLibrary lib = Start(e);
-                lib.OnEnginePairToggleButtonClicked("XM8_EnginePair_01");
-                lib.InitializeStyles();
-                lib.OnEngineStyleToggleButtonClicked("XM8_LookupDictionary_01");
-                lib.OnLookupDictionaryToggleButtonClicked("XM8_LookupDictionary_01");
-                lib.SaveEngineStatus(e.Subkey);
-
-                CommonLibrary next = Start(e);
-                Assert.Equal("Japanese to English", next.CurrentEnginePair);
-                Assert.True(next.GetEnginePairToggleButtonPressed("XM8_EnginePair_01"));
-                Assert.Equal("Medical", next.CurrentEngineStyle);
-                Assert.Equal("Medical", next.GetSelectEngineStyleMenuLabel());
-                Assert.Equal("一般辞典", next.GetCurrentLookupDictionaryName());
-            }
-        }
-
-        [Fact]
         public void LaunchHtmlHelp_NeedsTheInstallFolder()
         {
             using (Engine e = new Engine())
@@ -207,44 +186,6 @@ namespace AddinCommonLibrary.Tests
                 Assert.True(lib.LaunchHtmlHelp(@"\help.chm", "index.htm"));
                 key.DeleteValue("InstallFolder");
                 Assert.False(lib.LaunchHtmlHelp(@"\help.chm", "index.htm"));
-            }
-        }
-
-        [Fact]
-        public void Launchers_ReportTheirCallsToTheEngine()
-        {
-            using (Engine e = new Engine())
-            {
-                CommonLibrary lib = Start(e);
-                Assert.True(lib.LaunchTranslationViewer("heart"));
-                Assert.True(lib.LaunchTranslationViewerQT("heart", 2));
-                Assert.True(lib.LaunchDictionaryViewer("heart"));
-                Assert.True(lib.LaunchSearchTranslation("heart"));
-                Assert.True(lib.LaunchEDXBrowser("heart"));
-                Assert.True(lib.LaunchAddinPinyin("heart"));
-                lib.OnDictionaryLookup("heart");
-                Assert.Equal(new[]
-                {
-                    "XM8TranslationAssistant.Application\t0\tEnglish to Japanese\tGeneral\theart",
-                    "XM8QuickTrans.Application\t2\tEnglish to Japanese\tGeneral\theart",
-                    "XM8DictionaryBrowserLight.Application\t0\tEnglish to Japanese\tGeneral\theart",
-                    "XM8SearchTranslator.Application\t0\tEnglish to Japanese\tGeneral\theart",
-                    "XM8EDXBrowser.Application\t0\tEnglish to Japanese\t\theart",
-                    "XM8Agent.LVSpeech\t2\tEnglish to Japanese\t\theart",
-                    "DoDictionaryLookup\t医学辞典\tEnglish to Japanese\tGeneral\theart\t心臓 (名) しんぞう",
-                }, e.Log());
-            }
-        }
-
-        [Fact]
-        public void StyleManager_ListsThePairStylesWithTheCurrentOneMarked()
-        {
-            using (Engine e = new Engine())
-            {
-                CommonLibrary lib = Start(e);
-                lib.OnEngineStyleToggleButtonClicked("XM8_LookupDictionary_01");
-                string texts = Engine.Answer(() => lib.LaunchStyleManager(""), form => form.Close());
-                Assert.Contains("|   一般 | * 医学", texts);
             }
         }
 

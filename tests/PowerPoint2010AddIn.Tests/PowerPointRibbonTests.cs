@@ -133,7 +133,10 @@ namespace PowerPoint2010AddIn.Tests
             using (Engine e = new Engine("PowerPoint"))
             {
                 Host host = Start(e, "<slide><textbox selected=\"1\">" + string.Concat(Enumerable.Repeat("<p>heart</p>", 2000)) + "</textbox></slide>");
-                Engine.Answer(() => host.Run("click", "XM8_TranslationOverwrite"), form => ((Button)form.AcceptButton).PerformClick(), form => form.Text == "Translating");
+                Microsoft.Office.StandIn.TextStore store = ((Microsoft.Office.Interop.PowerPoint.Application)host.Application).ActiveWindow.Selection.ShapeRange[1].TextFrame.Store;
+                // Cancel once the walk has translated its start.
+                Engine.Answer(() => host.Run("click", "XM8_TranslationOverwrite"), form => ((Button)form.AcceptButton).PerformClick(), form => form.Text == "Translating" && Engine.StartsWith(store, "心臓"));
+                Assert.StartsWith("<textbox><p>" + Translated + "心臓</r></p><p>", Shapes(host)[0]);
                 Assert.EndsWith("<p>heart</p></textbox>", Shapes(host)[0]);
                 Assert.Empty(Application.OpenForms);
             }

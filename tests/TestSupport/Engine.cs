@@ -64,6 +64,19 @@ namespace TestSupport
             return host;
         }
 
+        // Whether the text starts with start yet, read while a command on another thread edits it.
+        public static bool StartsWith(Microsoft.Office.StandIn.TextStore store, string start)
+        {
+            try
+            {
+                return store.Text.ToString(0, start.Length) == start;
+            }
+            catch (Exception)
+            {
+                return false;
+            }
+        }
+
         // Acts on the first open form that matches, on the form's own thread, while show runs;
         // returns the form's texts.
         public static string Answer(Action show, Action<Form> answer, Func<Form, bool> which = null)

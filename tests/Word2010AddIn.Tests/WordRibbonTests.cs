@@ -89,7 +89,10 @@ namespace Word2010AddIn.Tests
             using (Engine e = new Engine("Word"))
             {
                 Host host = Start(e, "<p><start/>heart</p>" + string.Concat(Enumerable.Repeat("<p>heart</p>", 2000)) + "<p>heart<end/></p>");
-                Engine.Answer(() => host.Run("click", "XM7_TranslationOverwrite"), form => ((Button)form.AcceptButton).PerformClick(), form => form.Text == "Translating");
+                Microsoft.Office.StandIn.TextStore store = ((Microsoft.Office.Interop.Word.Application)host.Application).ActiveDocument.Store;
+                // Cancel once the walk has translated its start.
+                Engine.Answer(() => host.Run("click", "XM7_TranslationOverwrite"), form => ((Button)form.AcceptButton).PerformClick(), form => form.Text == "Translating" && Engine.StartsWith(store, "心臓"));
+                Assert.StartsWith(Doc("<start /><r font=\"MS Mincho\" size=\"12\">心臓</r>").Replace("\n</word>", ""), host.Show());
                 Assert.EndsWith("<p><r font=\"Times\" size=\"12\">heart</r></p>\n</word>", host.Show());
                 Assert.Empty(Application.OpenForms);
             }
