@@ -57,6 +57,7 @@ Public Class OfficeHelperLib
         Dim mCount As Long
         Dim gCount As Long
         Dim nStep As Long
+        Dim pLoop As Long
         Dim newWords As Word.Range
 
         SearchCurrentPos = 0
@@ -76,8 +77,8 @@ Public Class OfficeHelperLib
                 Exit While
             End If
 
-            ' Set when the probe was clamped to the first or last word; that word has just
-            ' been compared, so a further miss returns 0.
+            ' Set when the probe was clamped to the first or last word, or turned back to the
+            ' word it came from; that word has just been compared, so a further miss returns 0.
             If IsEqual = True Then
                 Exit Function
             End If
@@ -95,6 +96,7 @@ Public Class OfficeHelperLib
                 nStep = 1
             End If
 
+            pLoop = bLoop
             bLoop = gCount
 
             If posWords.Start < newWords.Start Then
@@ -115,6 +117,12 @@ Public Class OfficeHelperLib
                     IsEqual = True
                 End If
 
+            End If
+
+            ' The probe comes back to the word compared before it only with a step of 1, when the
+            ' start lies inside a word, between two neighbouring word starts that both missed.
+            If gCount = pLoop Then
+                IsEqual = True
             End If
 
         End While
@@ -472,7 +480,7 @@ handler:
         ' Defaults for a part the reference leaves out; Val turns both texts into numbers at
         ' the end.
         myRow = "1048576"
-        myColumn = "16383"
+        myColumn = "16384"
 
         searchString = "C"
         beforeC = InStr(strPos, searchString)
