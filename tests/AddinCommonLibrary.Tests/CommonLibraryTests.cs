@@ -98,7 +98,7 @@ namespace AddinCommonLibrary.Tests
             using (Engine e = new Engine())
             {
                 CommonLibrary lib = Start(e);
-                Assert.Equal(Menu("EngineStyle", "XM8_LookupDictionary_00", "一般", "XM8_LookupDictionary_01", "医学"), lib.GetEngineStyleDynamicMenuString());
+                Assert.Equal(Menu("EngineStyle", "XM8_EngineStyle_00", "一般", "XM8_EngineStyle_01", "医学"), lib.GetEngineStyleDynamicMenuString());
                 Assert.Equal(Menu("LookupDictionary", "XM8_LookupDictionary_00", "医学辞典", "XM8_LookupDictionary_01", "一般辞典"), lib.GetLookupDynamicMenuString());
 
                 lib.OnEnginePairToggleButtonClicked("XM8_EnginePair_01");
@@ -108,9 +108,9 @@ namespace AddinCommonLibrary.Tests
                 Assert.Equal("Japanese", lib.CurrentEngineSource);
                 Assert.Equal("General", lib.CurrentEngineStyle);
 
-                lib.OnEngineStyleToggleButtonClicked("XM8_LookupDictionary_01");
+                lib.OnEngineStyleToggleButtonClicked("XM8_EngineStyle_01");
                 Assert.Equal("Medical", lib.CurrentEngineStyle);
-                Assert.True(lib.GetEngineStyleToggleButtonPressed("XM8_LookupDictionary_01"));
+                Assert.True(lib.GetEngineStyleToggleButtonPressed("XM8_EngineStyle_01"));
 
                 lib.OnLookupDictionaryToggleButtonClicked("XM8_LookupDictionary_01");
                 Assert.Equal("一般辞典", lib.GetCurrentLookupDictionaryName());

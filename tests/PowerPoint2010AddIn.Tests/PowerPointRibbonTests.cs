@@ -213,7 +213,7 @@ namespace PowerPoint2010AddIn.Tests
                 Host host = Start(e, "<slide/>");
                 host.Run("pick", "XM8_EnginePair_01");
                 host.Run("menu", "XM8_SelectEngineStyle");
-                host.Run("pick", "XM8_LookupDictionary_01");
+                host.Run("pick", "XM8_EngineStyle_01");
                 host.Run("menu", "XM8_LookupDictionaryMenu");
                 host.Run("pick", "XM8_LookupDictionary_01");
                 host.Shutdown();

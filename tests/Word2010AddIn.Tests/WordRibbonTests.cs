@@ -139,7 +139,7 @@ namespace Word2010AddIn.Tests
                 Host host = Start(e, "<p/>");
                 host.Run("pick", "XM8_EnginePair_01");
                 host.Run("menu", "XM7_SelectEngineStyle");
-                host.Run("pick", "XM8_LookupDictionary_01");
+                host.Run("pick", "XM8_EngineStyle_01");
                 host.Run("menu", "XM7_LookupDictionaryMenu");
                 host.Run("pick", "XM8_LookupDictionary_01");
                 host.Shutdown();

@@ -71,6 +71,7 @@ namespace AddinCommonLibrary
         private static string fEnginePairsKeyBase = "XM8_EnginePair_";
         private static string fEngineSourcesKeyBase = "XM8_EngineSource_";
         private static string fEngineTargetsKeyBase = "XM8_EngineTarget_";
+        private static string fEngineStylesKeyBase = "XM8_EngineStyle_";
         private static string fLookupDictionaryKeyBase = "XM8_LookupDictionary_";
 
         // Lookup Status
@@ -382,10 +383,9 @@ namespace AddinCommonLibrary
                     fEngineStylesKey = Array.CreateInstance(typeof(string), i);
                     for (int j = 0; j < i; j++)
                     {
-                        // Style menu ids share the lookup-dictionary prefix, so style ids and
-                        // dictionary ids look alike, such as "..._00". Each menu uses only its own
-                        // callbacks, so the ids do not collide in behaviour.
-                        fEngineStylesKey.SetValue(fLookupDictionaryKeyBase + j.ToString("d2"), j);
+                        // Style menu ids have a prefix of their own, so they never repeat the
+                        // lookup dictionary menu's ids; ribbon control ids must be unique.
+                        fEngineStylesKey.SetValue(fEngineStylesKeyBase + j.ToString("d2"), j);
                     }
 
                     // fCurrentEngineStyle is reset to 0 on pair changes but not on load, so the
@@ -1364,6 +1364,7 @@ namespace AddinCommonLibrary
 
                 RegistryKey rk = Registry.LocalMachine.OpenSubKey(fHelpInfoKey);
                 string strFolder = rk.GetValue(fHelpInfoName).ToString();
+                rk.Close();
                 // The file name is appended with no separator, so it must start with a backslash,
                 // for example "\guide.chm". A missing key or value throws and returns false.
                 helpFile = strFolder + @"\AddinFiles" + file;
