@@ -262,7 +262,7 @@ Public NotInheritable Class ThisAddIn
 
             Dim wdApp As Word.Application
             wdApp = Me.Application.ActiveInspector.WordEditor.Application
-            If wdApp.Selection.Text.Length = 0 Then
+            If wdApp.Selection.Start = wdApp.Selection.End Then
                 MsgBox(ERROR_NO_TEXT, _
                     MsgBoxStyle.OkOnly + MsgBoxStyle.Information, AddinName)
                 Exit Function

@@ -643,7 +643,7 @@ Partial Public NotInheritable Class ThisAddIn
         Dim myWordApp As Word.Application
         myWordApp = Me.Application.Inspectors.Item(1).WordEditor.Application
 
-        If myWordApp.Selection.Text.Length() = 0 Then
+        If myWordApp.Selection.Start = myWordApp.Selection.End Then
             MsgBox(ERROR_NO_SELTEXT, MsgBoxStyle.Information, AddinName)
             Exit Function
         End If
