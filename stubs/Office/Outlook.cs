@@ -21,7 +21,7 @@ namespace Microsoft.Office.Interop.Outlook
         public string Version { get; set; } = "14.0.0.0";
 
         // The folder that the explorer shows; a saved copy joins it.
-        public List<MailItem> Items { get; } = new List<MailItem>();
+        public List<OutlookItem> Items { get; } = new List<OutlookItem>();
 
         public Inspectors Inspectors { get; } = new Inspectors();
 
@@ -45,7 +45,7 @@ namespace Microsoft.Office.Interop.Outlook
         public Core.CommandBars CommandBars { get; } = new Core.CommandBars();
     }
 
-    public class Selection : List<MailItem>
+    public class Selection : List<OutlookItem>
     {
         public new object this[int index] => base[index - 1];
     }
@@ -57,18 +57,18 @@ namespace Microsoft.Office.Interop.Outlook
 
     public class Inspector
     {
-        public MailItem CurrentItem { get; set; }
+        public OutlookItem CurrentItem { get; set; }
 
         // A Word document, or null for a note.
         public object WordEditor { get; set; }
     }
 
     // Every item class: mail, post, appointment, contact, task, note and others.
-    public class MailItem
+    public class OutlookItem
     {
         private readonly Application fApplication;
 
-        public MailItem(Application application, OlObjectClass itemClass)
+        public OutlookItem(Application application, OlObjectClass itemClass)
         {
             fApplication = application;
             Class = itemClass;
@@ -80,9 +80,10 @@ namespace Microsoft.Office.Interop.Outlook
 
         public string Body { get; set; } = "";
 
-        public MailItem Copy()
+        // A copy of the same item class, subject and body.
+        public OutlookItem Copy()
         {
-            return new MailItem(fApplication, Class) { Subject = Subject, Body = Body };
+            return (OutlookItem)MemberwiseClone();
         }
 
         public void Save()
@@ -120,6 +121,15 @@ namespace Microsoft.Office.Interop.Outlook
                 }
                 return new Inspector { CurrentItem = this, WordEditor = editor };
             }
+        }
+    }
+
+    // A mail item. Items of the other classes are no mail items, so a cast to MailItem fails for
+    // them, as in Outlook.
+    public class MailItem : OutlookItem
+    {
+        public MailItem(Application application) : base(application, OlObjectClass.olMail)
+        {
         }
     }
 }

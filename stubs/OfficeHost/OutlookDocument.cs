@@ -24,11 +24,9 @@ namespace OfficeHost
             foreach (XElement element in root.Elements().Where(e => e.Name != "inspector"))
             {
                 OlObjectClass itemClass = (OlObjectClass)Enum.Parse(typeof(OlObjectClass), "ol" + element.Name.LocalName, true);
-                MailItem item = new MailItem(application, itemClass)
-                {
-                    Subject = (string)element.Attribute("subject") ?? "",
-                    Body = string.Join("\r\n", element.Elements("p").Select(p => p.Value)),
-                };
+                OutlookItem item = itemClass == OlObjectClass.olMail ? new MailItem(application) : new OutlookItem(application, itemClass);
+                item.Subject = (string)element.Attribute("subject") ?? "";
+                item.Body = string.Join("\r\n", element.Elements("p").Select(p => p.Value));
                 application.Items.Add(item);
                 if ((string)element.Attribute("selected") == "1")
                 {
@@ -37,7 +35,7 @@ namespace OfficeHost
             }
             foreach (XElement element in root.Elements("inspector"))
             {
-                MailItem item = application.Items[(int)element.Attribute("item") - 1];
+                OutlookItem item = application.Items[(int)element.Attribute("item") - 1];
                 Inspector inspector = item.GetInspector;
                 if (element.Elements("p").Any())
                 {
@@ -52,7 +50,7 @@ namespace OfficeHost
         private static string Save(XElement root, Application application)
         {
             string text = new XElement("outlook", root.Attributes()).ToString().Replace(" />", ">");
-            foreach (MailItem item in application.Items)
+            foreach (OutlookItem item in application.Items)
             {
                 text += "\n  " + new XElement(item.Class.ToString().Substring(2).ToLower(),
                     new XAttribute("subject", item.Subject),

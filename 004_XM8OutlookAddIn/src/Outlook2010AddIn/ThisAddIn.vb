@@ -210,7 +210,7 @@ Public NotInheritable Class ThisAddIn
     Private Function GetSelectedText_Dictionary() As String
         On Error Resume Next
         Dim selItems As Outlook.Selection
-        Dim itmItem As Outlook.MailItem
+        Dim itmItem As Object
         Dim insItem As Outlook.Inspector
         Dim wdApp As Word.Application
 
@@ -703,7 +703,7 @@ ErrorHandling:
             'without saving .oft template, it'll be failed to translate by Trtool
             'when deside if an item is selected  
             Dim insItem As Outlook.Inspector
-            Dim itmItem As Outlook.MailItem
+            Dim itmItem As Object
             Dim wdApp1 As Word.Application
 
             itmItem = itemSource

@@ -284,8 +284,7 @@ Partial Public Class OutlookRibbon
             Return text
         End If
 
-        Dim thisItem As Outlook.MailItem = sel.Item(1)
-        ActiveDoc = thisItem.GetInspector
+        ActiveDoc = sel.Item(1).GetInspector
         ActiveWord = ActiveDoc.WordEditor.Application
 
         ' When the Word selection has no text, the item body is used.

@@ -607,8 +607,7 @@ Partial Public NotInheritable Class ThisAddIn
             Exit Function
         End If
 
-        Dim myMailItem As Outlook.MailItem = myItems.Item(1)
-        Dim myInspector As Outlook.Inspector = myMailItem.GetInspector
+        Dim myInspector As Outlook.Inspector = myItems.Item(1).GetInspector
         myWordApp = myInspector.WordEditor.Application
 
         If (myWordApp.Selection.Text Is Nothing) Then
@@ -1344,8 +1343,7 @@ L0:
         If itemSource.Class <> Outlook.OlObjectClass.olNote Then
             Dim myWordApp As Word.Application
             Dim myInspector As Outlook.Inspector
-            Dim myMailItem As Outlook.MailItem = itemSource
-            myInspector = myMailItem.GetInspector
+            myInspector = itemSource.GetInspector
             myWordApp = myInspector.WordEditor.Application
             If myWordApp.Selection Is Nothing Then
                 strSource = itemSource.Body
