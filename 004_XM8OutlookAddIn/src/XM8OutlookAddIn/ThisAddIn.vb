@@ -441,33 +441,31 @@ Partial Public NotInheritable Class ThisAddIn
             .Enabled = IsEngineEnable
         End With
 
-        ' ralnonoCodeCRLF and ralnonoCodeCR are used here as indexes into the toolbar attribute
-        ' tables.
-        g_BtnFontSet = g_CommandBar.Controls.Add(type:=myToolBarAttr.ControlTypes(ralnonoCodeCRLF), _
+        g_BtnFontSet = g_CommandBar.Controls.Add(type:=myToolBarAttr.ControlTypes(13), _
                                                Id:=Reflection.Missing.Value, _
-                                               Parameter:=myToolBarAttr.ControlKeys(ralnonoCodeCRLF), _
+                                               Parameter:=myToolBarAttr.ControlKeys(13), _
                                                Temporary:=Reflection.Missing.Value)
 
         With g_BtnFontSet
-            .Caption = myToolBarAttr.ControlCaptions(ralnonoCodeCRLF)
-            .Tag = myToolBarAttr.ControlKeys(ralnonoCodeCRLF)
-            .Style = CType(myToolBarAttr.ControlStyles(ralnonoCodeCRLF), MsoButtonStyle)
-            .Parameter = myToolBarAttr.ControlParams(ralnonoCodeCRLF)
-            .BeginGroup = myToolBarAttr.ControlBeginGroups(ralnonoCodeCRLF)
+            .Caption = myToolBarAttr.ControlCaptions(13)
+            .Tag = myToolBarAttr.ControlKeys(13)
+            .Style = CType(myToolBarAttr.ControlStyles(13), MsoButtonStyle)
+            .Parameter = myToolBarAttr.ControlParams(13)
+            .BeginGroup = myToolBarAttr.ControlBeginGroups(13)
             .Picture = PictureConverter.ResourcePictureDisp("FontSetup")
         End With
 
-        g_BtnAddinHelp = g_CommandBar.Controls.Add(type:=myToolBarAttr.ControlTypes(ralnonoCodeCR), _
+        g_BtnAddinHelp = g_CommandBar.Controls.Add(type:=myToolBarAttr.ControlTypes(11), _
                                                Id:=Reflection.Missing.Value, _
-                                               Parameter:=myToolBarAttr.ControlKeys(ralnonoCodeCR), _
+                                               Parameter:=myToolBarAttr.ControlKeys(11), _
                                                Temporary:=Reflection.Missing.Value)
 
         With g_BtnAddinHelp
-            .Caption = myToolBarAttr.ControlCaptions(ralnonoCodeCR)
-            .Tag = myToolBarAttr.ControlKeys(ralnonoCodeCR)
-            .Style = CType(myToolBarAttr.ControlStyles(ralnonoCodeCR), MsoButtonStyle)
-            .Parameter = myToolBarAttr.ControlParams(ralnonoCodeCR)
-            .BeginGroup = myToolBarAttr.ControlBeginGroups(ralnonoCodeCR)
+            .Caption = myToolBarAttr.ControlCaptions(11)
+            .Tag = myToolBarAttr.ControlKeys(11)
+            .Style = CType(myToolBarAttr.ControlStyles(11), MsoButtonStyle)
+            .Parameter = myToolBarAttr.ControlParams(11)
+            .BeginGroup = myToolBarAttr.ControlBeginGroups(11)
             .Picture = PictureConverter.ResourcePictureDisp("AddinHelp")
         End With
 
