@@ -677,7 +677,7 @@ ErrorHandling:
     ''' <param name="itemSource">Source item provided with Outlook object model.</param>
     ''' <remarks></remarks>
     Public Sub TranslateItem(ByVal itemSource As Object, ByVal bBoth As Boolean)
-        On Error GoTo L1
+        On Error GoTo ErrorHandling
 
         Dim strDst As String
         Dim strSrc As String
@@ -775,11 +775,11 @@ ErrorHandling:
             MyNewItem.Display()
             MyNewItem = Nothing
         End If
-L0:
+Done:
         Exit Sub
-' Errors end the method silently through L0. Nothing is reported to the caller.
-L1:
-        Resume L0
+' Errors end the method silently through Done. Nothing is reported to the caller.
+ErrorHandling:
+        Resume Done
     End Sub
 
     ''' <summary>

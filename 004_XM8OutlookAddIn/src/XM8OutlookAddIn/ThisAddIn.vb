@@ -1118,7 +1118,7 @@ Partial Public NotInheritable Class ThisAddIn
 
     Private Function NormalTranslate() As Long
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandling
 
         Dim myChar As Word.Range
         Dim strTrans As String = AddinLib.SyncTranslate(m_strSource)
@@ -1158,11 +1158,11 @@ Partial Public NotInheritable Class ThisAddIn
             m_wdSelection.TypeText(strTrans)
             m_wdSelection.Font.Name = strOrgFont
         End If
-        GoTo L1
+        GoTo Done
 
 ' On an error, the translation is typed again without any font changes. The function still returns
 ' 1.
-L0:
+ErrorHandling:
         If m_bInsert Then
             m_wdSelection.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
             m_wdSelection.TypeText(vbVerticalTab & strTrans)
@@ -1170,7 +1170,7 @@ L0:
             m_wdSelection.TypeText(strTrans)
         End If
 
-L1:
+Done:
         NormalTranslate = 1
 
     End Function
@@ -1237,7 +1237,7 @@ L1:
 
     Private Function TranslateSentences(ByVal SelectRange As Word.Range) As Long
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandling
 
         Dim myRange As Word.Range
         Dim lResult As Long = 1
@@ -1274,7 +1274,7 @@ L1:
         TranslateSentences = lResult
         Exit Function
 
-L0:
+ErrorHandling:
         TranslateSentences = -2
 
     End Function
@@ -1321,7 +1321,7 @@ L0:
 
     Public Sub TranslateItem(ByVal itemSource As Object, ByVal bBoth As Boolean)
 
-        On Error GoTo L1
+        On Error GoTo ErrorHandling
 
         Dim nMode As Integer
         Dim bSelected As Boolean
@@ -1400,12 +1400,12 @@ L0:
             End With
         End If
 
-L0:
+Done:
         Exit Sub
 ' Any error while handling one item just ends that item. TranslateSelItems then goes on to the
 ' next one.
-L1:
-        Resume L0
+ErrorHandling:
+        Resume Done
 
     End Sub
 
