@@ -885,10 +885,10 @@ ErrorHandling:
         Return AddinLib.LaunchTranslationViewer(txt)
     End Function
 
-    Public Function LaunchTranslationViewerQT(ByVal int As Integer) As Boolean
+    Public Function LaunchTranslationViewerQT(ByVal nMode As Integer) As Boolean
         Dim seltext As String
         seltext = GetSelectedText()
-        Return AddinLib.LaunchTranslationViewerQT(seltext, int)
+        Return AddinLib.LaunchTranslationViewerQT(seltext, nMode)
     End Function
 
     Public Function LaunchDictionaryViewer() As Boolean

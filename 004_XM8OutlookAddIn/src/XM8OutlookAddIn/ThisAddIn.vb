@@ -1591,10 +1591,10 @@ ErrorHandling:
     ''' <summary>
     ''' The selected text to the quick viewer: mode 2 for the translation only, 1 for both.
     ''' </summary>
-    Public Function LaunchTranslationViewerQT(ByVal int As Integer) As Boolean
+    Public Function LaunchTranslationViewerQT(ByVal nMode As Integer) As Boolean
 
         Dim txt As String = GetSelectedText()
-        Return AddinLib.LaunchTranslationViewerQT(txt, int)
+        Return AddinLib.LaunchTranslationViewerQT(txt, nMode)
 
     End Function
 
