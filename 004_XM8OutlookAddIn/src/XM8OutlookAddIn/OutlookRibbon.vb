@@ -13,10 +13,10 @@ Partial Public Class OutlookRibbon
     ''' GetCustomUI.
     ''' </summary>
     Private Const fXmlReplaseString As String = "###SELECT_ENGINE_PAIR###"
-    Private Const fWordXMLBaseFile As String = "XM8OutlookAddIn.OutlookRibbon.xml"
-    Private Const fWordXMLBaseFile2 As String = "XM8OutlookAddIn.OutlookRibbon2.xml"
-    Private Const fWordXMLBIFile As String = "XM8OutlookAddIn.OutlookEngine_BI.xml"
-    Private Const fWordXMLMLFile As String = "XM8OutlookAddIn.OutlookEngine_ML.xml"
+    Private Const fOutlookXMLBaseFile As String = "XM8OutlookAddIn.OutlookRibbon.xml"
+    Private Const fOutlookXMLBaseFile2 As String = "XM8OutlookAddIn.OutlookRibbon2.xml"
+    Private Const fOutlookXMLBIFile As String = "XM8OutlookAddIn.OutlookEngine_BI.xml"
+    Private Const fOutlookXMLMLFile As String = "XM8OutlookAddIn.OutlookEngine_ML.xml"
 
     Private Const fSelectEnginePairMenuID As String = "XM8_SelectEnginePair"
     Private Const fSelectEngineSourceMenuID As String = "XM8_SelectEngineSource"
@@ -58,9 +58,9 @@ Partial Public Class OutlookRibbon
         If ribbonID = "Microsoft.Outlook.Mail.Compose" Or _
                 ribbonID = "Microsoft.Outlook.Mail.Read" Or _
                 ribbonID = "Microsoft.Outlook.RSS" Then
-            XmlBase = GetResourceText(fWordXMLBaseFile)
-            EnginePairString_BI = GetResourceText(fWordXMLBIFile)
-            EnginePairString_ML = GetResourceText(fWordXMLMLFile)
+            XmlBase = GetResourceText(fOutlookXMLBaseFile)
+            EnginePairString_BI = GetResourceText(fOutlookXMLBIFile)
+            EnginePairString_ML = GetResourceText(fOutlookXMLMLFile)
 
             ' With more than two engine pairs, the _ML fragment replaces the placeholder;
             ' otherwise the _BI fragment does. For example, a count of 2 gives _BI and a count of
@@ -71,9 +71,9 @@ Partial Public Class OutlookRibbon
                 XmlString = XmlBase.Replace(fXmlReplaseString, EnginePairString_BI)
             End If
         Else
-            XmlBase = GetResourceText(fWordXMLBaseFile2)
-            EnginePairString_BI = GetResourceText(fWordXMLBIFile)
-            EnginePairString_ML = GetResourceText(fWordXMLMLFile)
+            XmlBase = GetResourceText(fOutlookXMLBaseFile2)
+            EnginePairString_BI = GetResourceText(fOutlookXMLBIFile)
+            EnginePairString_ML = GetResourceText(fOutlookXMLMLFile)
 
             If (fThisAddin.GetEnginePairCount > 2) Then
                 XmlString = XmlBase.Replace(fXmlReplaseString, EnginePairString_ML)
