@@ -474,12 +474,12 @@ Public NotInheritable Class ThisAddIn
                 Exit For
             End If
         Next
-        ' Insert mode keeps the source and adds a manual line break, Chr(11), then the translation
-        ' after it. Overwrite mode types over the selected source.
+        ' Insert mode keeps the source and adds a manual line break, vbVerticalTab, then the
+        ' translation after it. Overwrite mode types over the selected source.
         If (m_bInsert) Then
             m_wdSelection.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
             m_wdSelection.Font.Name = m_strDstFont
-            m_wdSelection.TypeText(Chr(11) & strTransRes)
+            m_wdSelection.TypeText(vbVerticalTab & strTransRes)
             ' Restore the selection's font so text typed later does not inherit the target font.
             m_wdSelection.Font.Name = strFontName
         Else
