@@ -722,7 +722,7 @@ handler:
     ''' </summary>
     Public Function GetExcelRange(ByVal sourceRange As Excel.Range, _
         ByVal row As Long, _
-        ByVal coloumn As System.LoaderOptimization) As Excel.Range
+        ByVal coloumn As Long) As Excel.Range
 
         On Error GoTo Up
 
