@@ -53,8 +53,8 @@ namespace PowerPoint2010AddIn {
          if (this.DataHost == null) {
             return;
          }
-         if (((Microsoft.Office.Tools.ICachedDataProvider)this.DataHost).IsCacheInitialized) {
-            ((Microsoft.Office.Tools.ICachedDataProvider)this.DataHost).FillCachedData(this);
+         if (this.DataHost.IsCacheInitialized) {
+            this.DataHost.FillCachedData(this);
          }
       }
 
@@ -73,19 +73,19 @@ namespace PowerPoint2010AddIn {
       [System.Diagnostics.DebuggerNonUserCodeAttribute()]
       [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
       private void StartCaching(string MemberName) {
-         ((Microsoft.Office.Tools.ICachedDataProvider)this.DataHost).StartCaching(this, MemberName);
+         this.DataHost.StartCaching(this, MemberName);
       }
 
       [System.Diagnostics.DebuggerNonUserCodeAttribute()]
       [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
       private void StopCaching(string MemberName) {
-         ((Microsoft.Office.Tools.ICachedDataProvider)this.DataHost).StopCaching(this, MemberName);
+         this.DataHost.StopCaching(this, MemberName);
       }
 
       [System.Diagnostics.DebuggerNonUserCodeAttribute()]
       [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
       private bool IsCached(string MemberName) {
-         return ((Microsoft.Office.Tools.ICachedDataProvider)this.DataHost).IsCached(this, MemberName);
+         return this.DataHost.IsCached(this, MemberName);
       }
 
       [System.Diagnostics.DebuggerNonUserCodeAttribute()]
@@ -120,7 +120,7 @@ namespace PowerPoint2010AddIn {
       [System.Diagnostics.DebuggerNonUserCodeAttribute()]
       [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
       private bool NeedsFill(string MemberName) {
-         return ((Microsoft.Office.Tools.ICachedDataProvider)this.DataHost).NeedsFill(this, MemberName);
+         return this.DataHost.NeedsFill(this, MemberName);
       }
 
       [System.Diagnostics.DebuggerNonUserCodeAttribute()]
