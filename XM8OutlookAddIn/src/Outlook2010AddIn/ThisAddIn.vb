@@ -210,7 +210,6 @@ Public NotInheritable Class ThisAddIn
     Private Function GetSelectedText_Dictionary() As String
         On Error Resume Next
         Dim selItems As Outlook.Selection
-        Dim itmItem As Object
         Dim insItem As Outlook.Inspector
         Dim wdApp As Word.Application
 
@@ -229,8 +228,7 @@ Public NotInheritable Class ThisAddIn
             Exit Function
         End If
 
-        itmItem = selItems.Item(1)
-        insItem = itmItem.GetInspector
+        insItem = selItems.Item(1).GetInspector
         wdApp = insItem.WordEditor.Application
         If wdApp.Selection.Text Is Nothing Then
             GetSelectedText_Dictionary = ""
@@ -703,11 +701,9 @@ ErrorHandling:
             'without saving .oft template, it'll be failed to translate by Trtool
             'when deside if an item is selected  
             Dim insItem As Outlook.Inspector
-            Dim itmItem As Object
             Dim wdApp1 As Word.Application
 
-            itmItem = itemSource
-            insItem = itmItem.GetInspector
+            insItem = itemSource.GetInspector
 
 
             wdApp1 = insItem.WordEditor.Application

@@ -159,7 +159,6 @@ Partial Public NotInheritable Class ThisAddIn
 
     Private Sub ThisAddIn_Startup() Handles Me.Startup
 
-        Dim Application As Outlook.Application = Globals.ThisAddIn.Application
         Dim MajorVersion As String() = Application.Version.Split(".")
         ' Outlook reports a version such as "12.0.x", and major version 12 is the only case that
         ' gets the command bar toolbar. Other versions rely on the ribbon.
